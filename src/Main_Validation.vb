@@ -9,7 +9,8 @@ Module Main_Validation
     o.Yoffset = 200
     o.Device = 2
     o.Channels = "2:1:0:1"
-    o.Filename = "M:\work\rho\loom.avi"
+    o.Executable = My.Settings.Executable
+    o.Filename = My.Settings.Filename
 
     o.PlayFile()
 
@@ -17,7 +18,10 @@ Module Main_Validation
     Threading.Thread.Sleep(500)
 
     ' Send the foreground command to one of the MPlayer windows
-    AppActivate("Figure 1")
+    Try
+      AppActivate("Figure 1")
+    Catch e As Exception
+    End Try
 
     ' Wait a couple of seconds while playout starts.
     Threading.Thread.Sleep(2000)

@@ -43,6 +43,24 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("mplayer")>  _
+        Public ReadOnly Property Executable() As String
+            Get
+                Return CType(Me("Executable"),String)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("loom.avi")>  _
+        Public ReadOnly Property Filename() As String
+            Get
+                Return CType(Me("Filename"),String)
+            End Get
+        End Property
     End Class
 End Namespace
 
