@@ -186,7 +186,8 @@ Public Class MPlayerControl
         psiMPlayer.FileName = mplayer_executable
         ' With -slave MPlayer reads commands from standard input, which is why input is
         ' redirected.
-        psiMPlayer.Arguments = " -slave -quiet " & sGeometry & sChannels & " -vo gl " & movie_filename
+        ' The movie is quoted, so a path with spaces stays one argument.
+        psiMPlayer.Arguments = " -slave -quiet " & sGeometry & sChannels & " -vo gl """ & movie_filename & """"
         ' The standard streams can only be redirected when UseShellExecute is False.
         psiMPlayer.UseShellExecute = False
         psiMPlayer.CreateNoWindow = True

@@ -4,7 +4,8 @@ Imports Xunit
 
 Public Class PlayerTests
 
-    Private Shared ReadOnly movie As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "loom.avi")
+    ' The movie stands in a folder whose name has a space, as the test project copies it there.
+    Private Shared ReadOnly movie As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "movie folder", "loom.avi")
 
     ' A control set up as Main_Validation sets it up, with the given player.
     Private Shared Function NewPlayer(ByVal executable As String) As MPlayerControl
