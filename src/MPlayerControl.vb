@@ -198,7 +198,14 @@ Public Class MPlayerControl
         'Start a new process
         p = New Process()
         p.StartInfo = psiMPlayer
-        p.Start()
+        Try
+            p.Start()
+        Catch e As Exception
+            ' The error text is left in Response, and an empty output stream ends UpdateResponse.
+            sResponse = e.Message
+            srOut = StreamReader.Null
+            Exit Sub
+        End Try
 
         'Assign the command, out and error streams to the user workspace
         swCommand = p.StandardInput

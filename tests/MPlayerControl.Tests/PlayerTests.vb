@@ -51,6 +51,14 @@ Public Class PlayerTests
     End Sub
 
     <Fact>
+    Public Sub AStartThatFailsLeavesItsErrorInResponse()
+        ' The start's error is left in Response, where the host can see it.
+        Dim o As MPlayerControl = NewPlayer(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "no-such-player"))
+        o.PlayFile()
+        Assert.NotNull(WaitFor(o, "?*"))
+    End Sub
+
+    <Fact>
     Public Sub CommandsThatCannotBeWritten()
         ' With no player started the command is dropped after its four tries.
         Dim o As MPlayerControl = NewPlayer("mplayer")
