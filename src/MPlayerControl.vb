@@ -211,6 +211,8 @@ Public Class MPlayerControl
         swCommand = p.StandardInput
         srOut = p.StandardOutput
         srError = p.StandardError
+        ' The error stream is drained, so a player that writes much to it does not block.
+        srError.BaseStream.CopyToAsync(Stream.Null)
     End Sub
 
     ' Sub: Command

@@ -51,6 +51,21 @@ Public Class PlayerTests
     End Sub
 
     <Fact>
+    Public Sub KeepsReadingWhileThePlayerWritesMuchToStandardError()
+        ' A player that writes a megabyte of warnings to standard error before its reply.
+        Dim player As String = Path.GetTempFileName()
+        File.WriteAllText(player, "#!/bin/sh" & vbLf & "head -c 1000000 /dev/zero | tr '\0' w >&2" & vbLf & "echo ANS_LENGTH=10.00" & vbLf)
+        Process.Start("chmod", "+x " & player).WaitForExit()
+        Try
+            Dim o As MPlayerControl = NewPlayer(player)
+            o.PlayFile()
+            Assert.Equal("ANS_LENGTH=10.00", WaitFor(o, "ANS_LENGTH=*"))
+        Finally
+            File.Delete(player)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AStartThatFailsLeavesItsErrorInResponse()
         ' The start's error is left in Response, where the host can see it.
         Dim o As MPlayerControl = NewPlayer(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "no-such-player"))
